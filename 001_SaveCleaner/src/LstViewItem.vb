@@ -18,7 +18,7 @@ Public Class LstViewItem
 
             ' Takes the last path segment without ".sims3", so "...\Saves\Family.sims3" gives
             ' "Family". Setting SaveDir replaces the item's Text.
-            Dim j As String = i.ToString.Split("\"c)(i.ToString.Split("\"c).Count - 1).Replace(".sims3", "")
+            Dim j As String = i.ToString.Split(IO.Path.DirectorySeparatorChar)(i.ToString.Split(IO.Path.DirectorySeparatorChar).Count - 1).Replace(".sims3", "")
 
             Me.Text = Localize.mkString("Save Name: ") + j + vbNewLine
         End Set
