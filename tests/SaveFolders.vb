@@ -1,3 +1,5 @@
+Imports System.Reflection
+Imports s3pi.Package
 Imports Sims3RegistryKey
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
@@ -33,6 +35,65 @@ Public Class SaveFolders
         Dim form As New Save_Cleaner.Form1
         form.Show()
         Return form
+    End Function
+
+    ''' <summary>Form1 as the program opens it, with the save in dir selected.</summary>
+    Public Shared Function OpenFormOn(dir As String) As Save_Cleaner.Form1
+        Dim form As Save_Cleaner.Form1 = OpenForm()
+        DirectCast(form.Controls("lstSave"), ListView).Items.Cast(Of Save_Cleaner.LstViewItem).Single(Function(i) i.SaveDir = dir).Selected = True
+        Return form
+    End Function
+
+    ''' <summary>
+    ''' Clicks the button and answers each modal box that it opens in turn: a message box with the
+    ''' next answer, the folder dialog with Cancel, or with OK on the next answer's folder under $HOME.
+    ''' Gives the message boxes' texts.
+    ''' </summary>
+    Public Shared Function Click(form As Form, button As String, ParamArray answers As Object()) As List(Of String)
+        Dim texts As New List(Of String)
+        Dim answered As Integer = 0
+        Dim folderStep As Integer = 0
+        Dim timer As New Timer With {.Interval = 100}
+        AddHandler timer.Tick,
+            Sub()
+                Dim box As Form = Application.OpenForms.Cast(Of Form).LastOrDefault()
+                If box Is form OrElse box Is Nothing OrElse answered = answers.Length Then Return
+                If box.GetType().Name = "MessageBoxForm" Then
+                    texts.Add(CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)))
+                    box.DialogResult = CType(answers(answered), DialogResult)
+                    answered += 1
+                    Return
+                End If
+                Dim tree As TreeView = Descendants(box).OfType(Of TreeView).Single()
+                If TypeOf answers(answered) Is DialogResult Then
+                    Descendants(box).OfType(Of Button).Single(Function(b) b.Text = "Cancel").PerformClick()
+                    answered += 1
+                ElseIf folderStep = 0 Then
+                    tree.SelectedNode = tree.Nodes(0).Nodes(0)
+                    tree.SelectedNode.Expand()
+                    folderStep = 1
+                ElseIf folderStep = 1 Then
+                    tree.SelectedNode = tree.SelectedNode.Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = CStr(answers(answered)))
+                    folderStep = 2
+                Else
+                    Descendants(box).OfType(Of Button).Single(Function(b) b.Text = "OK").PerformClick()
+                    answered += 1
+                    folderStep = 0
+                End If
+            End Sub
+        timer.Start()
+        DirectCast(form.Controls(button), Button).PerformClick()
+        timer.Dispose()
+        Return texts
+    End Function
+
+    Private Shared Function Descendants(parent As Control) As IEnumerable(Of Control)
+        Return parent.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(Descendants(c)))
+    End Function
+
+    ''' <summary>The resources of a package file, read back.</summary>
+    Public Shared Function Resources(file As String) As IList(Of s3pi.Interfaces.IResourceIndexEntry)
+        Return Package.OpenPackage(1, file, False).GetResourceList()
     End Function
 
     ''' <summary>Writes a package file in the DBPF 2.0 layout, each resource stored as it is.</summary>
