@@ -16,7 +16,7 @@ Public Class TS3Registry
         For Each SubKey In subkeyList
             ' InStr returns 0 when "Create" is absent, so creation-tool keys and the base game key
             ' are both left out.
-            If InStr(SubKey, "Create") = 0 And SubKey <> "The Sims 3" Then
+            If InStr(SubKey, "Create", CompareMethod.Text) = 0 And Not String.Equals(SubKey, "The Sims 3", StringComparison.OrdinalIgnoreCase) Then
                 keywork = New TS3Key(SubKey)
                 packs.Add(keywork)
             End If
