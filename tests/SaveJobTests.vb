@@ -59,6 +59,11 @@ Public Class SaveJobTests
             Assert.Equal({&H1UI}, Types(visited))
             Assert.Equal({Memory, &H1UI}, Types(travel))
             Assert.NotEqual(SaveFolders.Resources(home)(1).Filesize, SaveFolders.Resources(travel)(0).Filesize)
+
+            File.Delete(travel)
+            Using form As Form1 = SaveFolders.OpenFormOn(save)
+                Assert.StartsWith("Save clean has stopped, and the save may be only partly cleaned: ", Assert.Single(SaveFolders.Click(form, "btnClean", DialogResult.OK)))
+            End Using
         End Using
     End Sub
 

@@ -7,6 +7,7 @@ Public Class StartTests
         Using saves As New SaveFolders
             Dim red As String = saves.Add("Sunset Valley")
             SaveFolders.WritePackage(Path.Combine(red, "Sunset Valley_0x1.nhd"), (&H12345678UI, New Byte(99) {}), (&H6B6D837EUI, SaveFolders.Png(Color.Red)))
+            SaveFolders.WritePackage(Path.Combine(red, "Twinbrook_0x2.nhd"), (&H6B6D837EUI, SaveFolders.Png(Color.Red)))
             Dim blue As String = saves.Add("Twinbrook")
             SaveFolders.WritePackage(Path.Combine(blue, "Twinbrook_0x1.nhd"), (&H6B6D837EUI, SaveFolders.Png(Color.Blue)))
             Using form As Form1 = SaveFolders.OpenForm()

@@ -37,6 +37,10 @@ Public Class Form1
                     ' Only the first thumbnail resource in each .nhd is used.
                     Exit For
                 Next
+                Package.ClosePackage(1, savePackage)
+                ' A save holds one .nhd for each world it has visited; it is listed once, with the
+                ' first thumbnail found.
+                If lstSave.ListView IsNot Nothing Then Exit For
             Next
 
         Next
@@ -172,9 +176,9 @@ Public Class Form1
                 MessageBox.Show(Localize.mkString("Save clean has been compelted!") + vbNewLine + Localize.mkString("I have shrinked your save from  ") + Format(OldSize, "0.00") + Localize.mkString(" MB to  ") + Format(Percent, "0.00") + " MB." + vbNewLine + Localize.mkString("The percentage is  ") + FormatPercent((OldSize - Percent) / OldSize, 2), Localize.mkString("Congratuations!"))
             Next
         Catch ex As Exception
-            ' Any exception stops the remaining work without a message, and the string from
-            ' ToString is discarded.
-            ex.ToString()
+            ' Any exception stops the remaining work, and the user is told that the save may be
+            ' only partly cleaned.
+            MessageBox.Show(Localize.mkString("Save clean has stopped, and the save may be only partly cleaned: ") + ex.Message, Localize.mkString("Attention"))
         End Try
     End Sub
 
@@ -240,6 +244,7 @@ Public Class Localize
 {"World Name: ", "世界名称： "}, _
 {"Save Name: ", "存档名称: "}, _
 {"Save clean has been compelted!", "存档清理完成！"}, _
+{"Save clean has stopped, and the save may be only partly cleaned: ", "存档清理已中断，存档可能只清理了一部分："}, _
 {"I have shrinked your save from  ", "我将您的存档从"}, _
 {" MB to  ", "MB 缩水到"}, _
 {"The percentage is  ", "百分比为："}, _

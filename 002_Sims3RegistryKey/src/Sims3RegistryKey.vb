@@ -21,6 +21,7 @@ Public Class TS3Registry
                 packs.Add(keywork)
             End If
         Next
+        TS3.Close()
         Return packs
     End Function
 #End Region
@@ -34,6 +35,7 @@ Public Class TS3Registry
             Dim installdir As String
             ' A missing value comes back as Nothing, not an empty string.
             installdir = CStr(TS3.GetValue("Install Dir"))
+            TS3.Close()
             Return installdir
         End Get
     End Property
