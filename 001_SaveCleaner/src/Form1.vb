@@ -54,13 +54,11 @@ Public Class Form1
     Private Sub btnClean_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClean.Click
         Try
             Dim OldSize As Double
-            Dim Percent As Double
+            Dim NewSize As Double
             For Each saveItem As LstViewItem In lstSave.SelectedItems
-                ' NewSize holds the folder's total bytes before any change. SizeN holds the total
-                ' afterwards.
-                Dim NewSize As Long = 0
+                Dim OldBytes As Long = 0
                 For Each file As String In IO.Directory.GetFiles(saveItem.SaveDir, "*.*", IO.SearchOption.AllDirectories)
-                    NewSize += My.Computer.FileSystem.GetFileInfo(file).Length
+                    OldBytes += My.Computer.FileSystem.GetFileInfo(file).Length
                 Next
                 For Each Save As String In IO.Directory.GetFiles(saveItem.SaveDir, "*.nhd", IO.SearchOption.AllDirectories)
 
@@ -161,19 +159,18 @@ Public Class Form1
                     Package.ClosePackage(1, travelDB)
 
                 End If
-                Dim SizeN As Long = 0
+                Dim NewBytes As Long = 0
                 For Each file As String In IO.Directory.GetFiles(saveItem.SaveDir, "*.*", IO.SearchOption.AllDirectories)
-                    SizeN += My.Computer.FileSystem.GetFileInfo(file).Length
+                    NewBytes += My.Computer.FileSystem.GetFileInfo(file).Length
                 Next
 
-                ' Converts bytes to MB, so 52,428,800 bytes gives 50.00. Percent holds the size
-                ' after cleaning.
-                OldSize = NewSize / 1024 / 1024
-                Percent = SizeN / 1024 / 1024
+                ' Converts bytes to MB, so 52,428,800 bytes gives 50.00.
+                OldSize = OldBytes / 1024 / 1024
+                NewSize = NewBytes / 1024 / 1024
 
                 ' Going from 50 to 40 MB reports 20.00%. An empty folder gives 0/0, which is NaN
                 ' for Double and does not throw.
-                MessageBox.Show(Localize.mkString("Save clean has been compelted!") + vbNewLine + Localize.mkString("I have shrinked your save from  ") + Format(OldSize, "0.00") + Localize.mkString(" MB to  ") + Format(Percent, "0.00") + " MB." + vbNewLine + Localize.mkString("The percentage is  ") + FormatPercent((OldSize - Percent) / OldSize, 2), Localize.mkString("Congratuations!"))
+                MessageBox.Show(Localize.mkString("Save clean has been compelted!") + vbNewLine + Localize.mkString("I have shrinked your save from  ") + Format(OldSize, "0.00") + Localize.mkString(" MB to  ") + Format(NewSize, "0.00") + " MB." + vbNewLine + Localize.mkString("The percentage is  ") + FormatPercent((OldSize - NewSize) / OldSize, 2), Localize.mkString("Congratuations!"))
             Next
         Catch ex As Exception
             ' Any exception stops the remaining work, and the user is told that the save may be
