@@ -23,8 +23,8 @@ Public Class Form1
                 ' passes True.
                 Dim savePackage As IPackage = Package.OpenPackage(1, Save, False)
                 Dim TypeList As UInteger() = New UInteger() {&H6B6D837EUI}
-                Dim l As IList(Of IResourceIndexEntry) = savePackage.FindAll(Function(rie As IResourceIndexEntry) TypeList.Contains(rie.ResourceType))
-                For Each rie As IResourceIndexEntry In l
+                Dim thumbnails As IList(Of IResourceIndexEntry) = savePackage.FindAll(Function(rie As IResourceIndexEntry) TypeList.Contains(rie.ResourceType))
+                For Each rie As IResourceIndexEntry In thumbnails
                     Dim img As Image = Bitmap.FromStream(WrapperDealer.GetResource(1, savePackage, rie).Stream)
                     imgSave.Images.Add(img)
                     lstSave.ImageIndex = i
@@ -182,9 +182,9 @@ Public Class Form1
     Private Sub btnClearMemory_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClearMemory.Click
         If MessageBox.Show(Localize.mkString("Before clear all memories, make sure you have disable memory in the game."), Localize.mkString("Attention"), MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
             For Each Save As LstViewItem In Me.lstSave.SelectedItems
-                For Each dir As String In IO.Directory.GetFiles(Save.SaveDir, "*.nhd", IO.SearchOption.AllDirectories)
+                For Each nhdfile As String In IO.Directory.GetFiles(Save.SaveDir, "*.nhd", IO.SearchOption.AllDirectories)
 
-                    Dim SaveP As IPackage = Package.OpenPackage(1, dir, True)
+                    Dim SaveP As IPackage = Package.OpenPackage(1, nhdfile, True)
                     For Each ree As IResourceIndexEntry In SaveP.GetResourceList
                         ' Unlike Clean, this deletes every resource of this Memsize regardless of
                         ' type, in both .nhd and .package files.
@@ -198,9 +198,9 @@ Public Class Form1
 
                 Next
 
-                For Each dir2 As String In IO.Directory.GetFiles(Save.SaveDir, "*.package", IO.SearchOption.AllDirectories)
+                For Each packagefile As String In IO.Directory.GetFiles(Save.SaveDir, "*.package", IO.SearchOption.AllDirectories)
 
-                    Dim SaveP2 As IPackage = Package.OpenPackage(1, dir2, True)
+                    Dim SaveP2 As IPackage = Package.OpenPackage(1, packagefile, True)
                     For Each ree2 As IResourceIndexEntry In SaveP2.GetResourceList
                         If ree2.Memsize = 174904 Then
                             SaveP2.DeleteResource(ree2)
@@ -216,12 +216,12 @@ Public Class Form1
     End Sub
 
     Private Sub btnBackup_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBackup.Click
-        Dim Openfile As New FolderBrowserDialog With {.ShowNewFolderButton = True, .Description = Localize.mkString("Please choose the folder to which you want to put your save. Please note that this is an auto-overwrite function")}
-        If Openfile.ShowDialog = Windows.Forms.DialogResult.OK Then
+        Dim FolderDialog As New FolderBrowserDialog With {.ShowNewFolderButton = True, .Description = Localize.mkString("Please choose the folder to which you want to put your save. Please note that this is an auto-overwrite function")}
+        If FolderDialog.ShowDialog = Windows.Forms.DialogResult.OK Then
             For Each item As LstViewItem In Me.lstSave.SelectedItems
                 ' Copies the save folder's contents straight into the chosen folder, not into a
                 ' subfolder, and overwrites files with the same name.
-                My.Computer.FileSystem.CopyDirectory(item.SaveDir, Openfile.SelectedPath, True)
+                My.Computer.FileSystem.CopyDirectory(item.SaveDir, FolderDialog.SelectedPath, True)
             Next
             MessageBox.Show(Localize.mkString("Save has been backup!"))
         End If

@@ -14,13 +14,13 @@ Public Class LstViewItem
 
             m_SaveDir = value
 
-            Dim i As New IO.DirectoryInfo(value)
+            Dim saveFolder As New IO.DirectoryInfo(value)
 
             ' Takes the last path segment without ".sims3", so "...\Saves\Family.sims3" gives
             ' "Family". Setting SaveDir replaces the item's Text.
-            Dim j As String = i.ToString.Split(IO.Path.DirectorySeparatorChar)(i.ToString.Split(IO.Path.DirectorySeparatorChar).Count - 1).Replace(".sims3", "")
+            Dim saveName As String = saveFolder.ToString.Split(IO.Path.DirectorySeparatorChar)(saveFolder.ToString.Split(IO.Path.DirectorySeparatorChar).Count - 1).Replace(".sims3", "")
 
-            Me.Text = Localize.mkString("Save Name: ") + j + vbNewLine
+            Me.Text = Localize.mkString("Save Name: ") + saveName + vbNewLine
         End Set
 
     End Property
