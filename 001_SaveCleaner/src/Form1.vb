@@ -4,7 +4,6 @@ Imports s3pi.Interfaces
 Imports System.IO
 Imports Sims3RegistryKey
 Public Class Form1
-    Dim m As Integer
 
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim i As Integer = 0

@@ -3,7 +3,7 @@
 ''' </summary>
 Public Class LstViewItem
     Inherits ListViewItem
-    Private Property m_SaveDir As String
+    Private m_SaveDir As String
 
 
     Public Property SaveDir As String

@@ -5,7 +5,6 @@ Public Class TS3Registry
 #Region "GetPackRegistrykey"
     Public Shared Function GetPackRegistrykey() As IList(Of TS3Key)
         Dim packs As New List(Of TS3Key)
-        Dim keywork As TS3Key
         Dim TS3 As RegistryKey
         ' The key must exist; otherwise OpenSubKey returns Nothing and GetSubKeyNames throws.
         TS3 = Registry.LocalMachine.OpenSubKey("SOFTWARE\Sims", False)
@@ -17,8 +16,7 @@ Public Class TS3Registry
             ' InStr returns 0 when "Create" is absent, so creation-tool keys and the base game key
             ' are both left out.
             If InStr(SubKey, "Create", CompareMethod.Text) = 0 And Not String.Equals(SubKey, "The Sims 3", StringComparison.OrdinalIgnoreCase) Then
-                keywork = New TS3Key(SubKey)
-                packs.Add(keywork)
+                packs.Add(New TS3Key(SubKey))
             End If
         Next
         TS3.Close()
